@@ -1,0 +1,348 @@
+using ObteVio.My;
+using Microsoft.VisualBasic.CompilerServices;
+using Microsoft.Win32;
+using System;
+using System.ComponentModel;
+using System.Data;
+using System.IO;
+using System.Runtime.CompilerServices;
+using System.Text;
+using System.Xml;
+using static ObteVio.modCommon;
+
+namespace ObteVio
+{
+    /// <summary>
+    /// Exports the rows of a DataTable to a collection XML file on a background worker, fetching
+    /// each profile from the helper.
+    /// </summary>
+    public class clsSaveToXML
+    {
+        public delegate void ExportDoneEventHandler();
+
+        public delegate void ExportProgressEventHandler(int Index);
+
+        public delegate void ExportStartedEventHandler(int TotalProfiles);
+
+        private ExportDoneEventHandler ExportDoneEvent;
+
+        private ExportProgressEventHandler ExportProgressEvent;
+
+        private ExportStartedEventHandler ExportStartedEvent;
+        private BackgroundWorker withEventsField_m_Bgw;
+
+        private string m_FileName;
+        private StringBuilder m_Sb;
+        private DataTable m_TitleTable;
+
+        private int m_totalProfiles;
+
+        private bool m_WasCancelled;
+
+        public clsSaveToXML()
+        {
+            m_Bgw = new BackgroundWorker();
+            m_Sb = new StringBuilder();
+        }
+
+        /// <summary>
+        /// Event add and remove use a compare-exchange loop, so handlers can be attached from any
+        /// thread without a lock.
+        /// </summary>
+        public event ExportDoneEventHandler ExportDone
+        {
+            add
+            {
+                ExportDoneEventHandler ExportDoneEvent = this.ExportDoneEvent;
+                ExportDoneEventHandler ExportDoneEvent2;
+                do
+                {
+                    ExportDoneEvent2 = ExportDoneEvent;
+                    ExportDoneEventHandler ExportDoneEvent3 = (ExportDoneEventHandler)(object)System.Delegate.Combine((System.Delegate)ExportDoneEvent2, (System.Delegate)value);
+                    ExportDoneEvent = System.Threading.Interlocked.CompareExchange<ExportDoneEventHandler>(ref this.ExportDoneEvent, ExportDoneEvent3, ExportDoneEvent2);
+                }
+                while ((object)ExportDoneEvent != (object)ExportDoneEvent2);
+            }
+
+            remove
+            {
+                ExportDoneEventHandler ExportDoneEvent = this.ExportDoneEvent;
+                ExportDoneEventHandler ExportDoneEvent2;
+                do
+                {
+                    ExportDoneEvent2 = ExportDoneEvent;
+                    ExportDoneEventHandler ExportDoneEvent3 = (ExportDoneEventHandler)(object)System.Delegate.Remove((System.Delegate)ExportDoneEvent2, (System.Delegate)value);
+                    ExportDoneEvent = System.Threading.Interlocked.CompareExchange<ExportDoneEventHandler>(ref this.ExportDoneEvent, ExportDoneEvent3, ExportDoneEvent2);
+                }
+                while ((object)ExportDoneEvent != (object)ExportDoneEvent2);
+            }
+        }
+
+        public event ExportProgressEventHandler ExportProgress
+        {
+            add
+            {
+                ExportProgressEventHandler ExportProgressEvent = this.ExportProgressEvent;
+                ExportProgressEventHandler ExportProgressEvent2;
+                do
+                {
+                    ExportProgressEvent2 = ExportProgressEvent;
+                    ExportProgressEventHandler ExportProgressEvent3 = (ExportProgressEventHandler)(object)System.Delegate.Combine((System.Delegate)ExportProgressEvent2, (System.Delegate)value);
+                    ExportProgressEvent = System.Threading.Interlocked.CompareExchange<ExportProgressEventHandler>(ref this.ExportProgressEvent, ExportProgressEvent3, ExportProgressEvent2);
+                }
+                while ((object)ExportProgressEvent != (object)ExportProgressEvent2);
+            }
+
+            remove
+            {
+                ExportProgressEventHandler ExportProgressEvent = this.ExportProgressEvent;
+                ExportProgressEventHandler ExportProgressEvent2;
+                do
+                {
+                    ExportProgressEvent2 = ExportProgressEvent;
+                    ExportProgressEventHandler ExportProgressEvent3 = (ExportProgressEventHandler)(object)System.Delegate.Remove((System.Delegate)ExportProgressEvent2, (System.Delegate)value);
+                    ExportProgressEvent = System.Threading.Interlocked.CompareExchange<ExportProgressEventHandler>(ref this.ExportProgressEvent, ExportProgressEvent3, ExportProgressEvent2);
+                }
+                while ((object)ExportProgressEvent != (object)ExportProgressEvent2);
+            }
+        }
+
+        public event ExportStartedEventHandler ExportStarted
+        {
+            add
+            {
+                ExportStartedEventHandler ExportStartedEvent = this.ExportStartedEvent;
+                ExportStartedEventHandler ExportStartedEvent2;
+                do
+                {
+                    ExportStartedEvent2 = ExportStartedEvent;
+                    ExportStartedEventHandler ExportStartedEvent3 = (ExportStartedEventHandler)(object)System.Delegate.Combine((System.Delegate)ExportStartedEvent2, (System.Delegate)value);
+                    ExportStartedEvent = System.Threading.Interlocked.CompareExchange<ExportStartedEventHandler>(ref this.ExportStartedEvent, ExportStartedEvent3, ExportStartedEvent2);
+                }
+                while ((object)ExportStartedEvent != (object)ExportStartedEvent2);
+            }
+
+            remove
+            {
+                ExportStartedEventHandler ExportStartedEvent = this.ExportStartedEvent;
+                ExportStartedEventHandler ExportStartedEvent2;
+                do
+                {
+                    ExportStartedEvent2 = ExportStartedEvent;
+                    ExportStartedEventHandler ExportStartedEvent3 = (ExportStartedEventHandler)(object)System.Delegate.Remove((System.Delegate)ExportStartedEvent2, (System.Delegate)value);
+                    ExportStartedEvent = System.Threading.Interlocked.CompareExchange<ExportStartedEventHandler>(ref this.ExportStartedEvent, ExportStartedEvent3, ExportStartedEvent2);
+                }
+                while ((object)ExportStartedEvent != (object)ExportStartedEvent2);
+            }
+        }
+
+        /// <summary>
+        /// Setting the worker moves the DoWork, ProgressChanged and RunWorkerCompleted handlers
+        /// from the old instance to the new one. Replacing the instance therefore keeps it wired.
+        /// </summary>
+        private BackgroundWorker m_Bgw
+        {
+            get
+            {
+                return withEventsField_m_Bgw;
+            }
+
+            [MethodImpl(MethodImplOptions.Synchronized)]
+            set
+            {
+                DoWorkEventHandler value_DoWork = new DoWorkEventHandler(m_Bgw_DoWork);
+                ProgressChangedEventHandler value_ProgressChanged = new ProgressChangedEventHandler(m_Bgw_ProgressChanged);
+                RunWorkerCompletedEventHandler value_RunWorkerCompleted = new RunWorkerCompletedEventHandler(m_Bgw_RunWorkerCompleted);
+                if (withEventsField_m_Bgw != null)
+                {
+                    withEventsField_m_Bgw.DoWork -= value_DoWork;
+                    withEventsField_m_Bgw.ProgressChanged -= value_ProgressChanged;
+                    withEventsField_m_Bgw.RunWorkerCompleted -= value_RunWorkerCompleted;
+                }
+
+                withEventsField_m_Bgw = value;
+                if (withEventsField_m_Bgw != null)
+                {
+                    withEventsField_m_Bgw.DoWork += value_DoWork;
+                    withEventsField_m_Bgw.ProgressChanged += value_ProgressChanged;
+                    withEventsField_m_Bgw.RunWorkerCompleted += value_RunWorkerCompleted;
+                }
+            }
+        }
+
+        /// <summary>
+        /// The flag set here makes completion skip writing the file, even though the worker still
+        /// finishes its current profile.
+        /// </summary>
+        public void Abort()
+        {
+            try
+            {
+                m_WasCancelled = true;
+                m_Bgw.CancelAsync();
+            }
+            catch (Exception ex)
+            {
+                clsError.ShowError(ex);
+            }
+        }
+
+        // Build profiles XML using HTTPJolie
+        private XmlDocument GetXML(string ID)
+        {
+            var X = new XmlDocument();
+            try
+            {
+
+                string _Command =
+                    string.Format("?cmd=\"xml\"&upc=\"{0}\"&ol=\"true\"&pers=\"true\"&sync=\"now\"", ID);
+                clsJolie JolieHTTP = new clsJolie();
+                var TcpData = JolieHTTP.GetResult(_Command);
+                if (TcpData.HTTPResult == "200")
+                {
+                    X.LoadXml(TcpData.RawData);
+                }
+
+                else
+                {
+                    System.Windows.MessageBox.Show(string.Format("Unexpected error from HTTPJolie, ID {0}", ID) + "\r\n" +
+                        TcpData.Description +
+                        "Please try again.");
+                    X = null;
+                }
+            }
+            catch (Exception ex)
+            {
+                clsError.ShowError(ex);
+                X = null;
+            }
+
+            return X;
+        }
+
+        private void m_Bgw_DoWork(object sender, DoWorkEventArgs e)
+        {
+            try
+            {
+                // The header declares windows-1252, but File.WriteAllText below writes UTF-8.
+                m_Sb.AppendLine(@"<?xml version=""1.0"" encoding=""windows-1252""?>");
+                m_Sb.AppendLine("<!--Exported from ObteVio-->"); // A good start
+                m_Sb.AppendLine("<Collection>");
+                string Id;
+
+                // Create profiles XML using PID
+                {
+                    int i;
+                    var loopTo = m_TitleTable.Rows.Count - 1;
+                    for (i = 0; i <= loopTo; i++)
+                    {
+                        if (m_Bgw.CancellationPending)
+                            break;
+                        // Column 5 of each row holds the ID passed to the helper as upc.
+                        Id = Conversions.ToString(m_TitleTable.Rows[i].ItemArray[5]);
+                        var Dv = GetXML(Id);
+                        if (Dv is object)
+                        {
+                            // Only the DVD root element of each profile is copied into the
+                            // collection.
+                            m_Sb.AppendLine(Dv.SelectSingleNode("DVD").OuterXml);
+                        }
+                        else
+                        {
+                            // A failed fetch stops the export. The cancel is seen at the start of
+                            // the next iteration, after this row's progress is reported.
+                            m_Bgw.CancelAsync();
+                        }
+
+                        // Reports the row index, not a percentage. For example, ten rows report 0
+                        // through 9.
+                        m_Bgw.ReportProgress(i);
+                    }
+                }
+            }
+            catch (Exception ex)
+            {
+                clsError.ShowError(ex);
+            }
+
+            // The closing tag is appended even after a cancel or an error, so a file written after
+            // a failed fetch is still well-formed.
+            m_Sb.Append("</Collection>");
+        }
+
+        private void m_Bgw_ProgressChanged(object sender, ProgressChangedEventArgs e)
+        {
+            ExportProgressEventHandler ExportProgressEvent = this.ExportProgressEvent;
+            if (ExportProgressEvent is object)
+                ExportProgressEvent(e.ProgressPercentage);
+        }
+
+        /// <summary>
+        /// Fires ExportDone both after a normal finish and after an Abort. The file is written only
+        /// when Abort was not called.
+        /// </summary>
+        private void m_Bgw_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
+        {
+            try
+            {
+                if (!m_WasCancelled)
+                    File.WriteAllText(m_FileName, m_Sb.ToString());
+                ExportDoneEventHandler ExportDoneEvent = this.ExportDoneEvent;
+                if (ExportDoneEvent is object)
+                    ExportDoneEvent();
+            }
+            catch (Exception ex)
+            {
+                clsError.ShowError(ex);
+            }
+        }
+
+        /// <summary>
+        /// Asks for a target file and starts the export. A null table, a cancelled dialog or zero
+        /// rows starts nothing and raises no events.
+        /// </summary>
+        public void SaveToXml(DataTable TitleTable)
+        {
+            try
+            {
+                // Reset so that a cancelled dialog leaves no file name from an earlier export.
+                m_FileName = string.Empty;
+                if (TitleTable is object)
+                {
+                    var SaveDialog = new Microsoft.Win32.SaveFileDialog();
+                    SaveDialog.DefaultExt = ".xml";
+                    SaveDialog.Title = "Select file for XML export";
+                    SaveDialog.Filter = "XML files|*.xml";
+                    if (SaveDialog.ShowDialog().GetValueOrDefault())
+                    {
+                        m_FileName = SaveDialog.FileName;
+                    }
+
+                    SaveDialog = null;
+                    if (m_FileName != string.Empty)
+                    {
+                        m_WasCancelled = false;
+                        m_totalProfiles = TitleTable.Rows.Count;
+                        m_TitleTable = TitleTable;
+                        if (m_totalProfiles > 0)
+                        {
+                            ExportStartedEventHandler ExportStartedEvent = this.ExportStartedEvent;
+                            if (ExportStartedEvent is object)
+                                ExportStartedEvent(m_totalProfiles);
+
+                            // Put stuff in separate thread for the requestdata to be able to abort
+                            m_Bgw = new BackgroundWorker();
+                            m_Bgw.WorkerReportsProgress = true;
+                            m_Bgw.WorkerSupportsCancellation = true;
+                            m_Bgw.RunWorkerAsync();
+                        }
+                    }
+                }
+            }
+            catch (Exception ex)
+            {
+                clsError.ShowError(ex);
+            }
+        }
+    }
+}
