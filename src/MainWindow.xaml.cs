@@ -401,7 +401,7 @@ namespace ObteVio
 		{
 			try
 			{
-				string strXMLCommand = string.Format("?cmd=\"covers\"&\"pid=\"{0}\"&ol=\"true\"&file=\"{1}\"", Pid, clsSettings.TempFolder);
+				string strXMLCommand = string.Format("?cmd=\"covers\"&pid=\"{0}\"&ol=\"true\"&file=\"{1}\"", Pid, clsSettings.TempFolder);
 				TCPResult HResult = modCommon.g_Jolie.GetResult(strXMLCommand);
 
 				if (HResult.HTTPResult == "200")
