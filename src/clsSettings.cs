@@ -66,9 +66,9 @@ namespace ObteVio
                 // hit a missing key.
                 m_RegKey = Registry.CurrentUser.CreateSubKey(@"Software\Solnovia Ixvaza\ObteVio");
 
-                // GetIpAddress runs on every load, because the default argument is evaluated even
-                // when a stored address exists.
-                IpAddress = Conversions.ToString(m_RegKey.GetValue(cIpAddress, GetIpAddress()));
+                // GetIpAddress runs only when no address is stored yet, so a stored address (such as
+                // 127.0.0.1) loads without reaching out to the fixed address it uses.
+                IpAddress = Conversions.ToString(m_RegKey.GetValue(cIpAddress) ?? GetIpAddress());
                 PortNum = Conversions.ToInteger(m_RegKey.GetValue(cPortNum, 41415));
                 // Booleans are stored as the strings "True" or "False". Conversions.ToBoolean
                 // parses either case.
