@@ -26,7 +26,7 @@ namespace ObteVio
         private static string GetSite(string ID)
         {
             string[] Parts = ID.Split('.');
-            string Locality = Parts.Length > 1 && Parts[1] != string.Empty ? Parts[1] : "0";
+            string Locality = Parts.Length > 1 ? Parts[1] : "0";
             string Site;
             return m_Sites.TryGetValue(Locality, out Site) ? Site : null;
         }
