@@ -982,7 +982,7 @@ namespace ObteVio
 				// Show the titles
 				if (m_TitleList.Count > 0)
 				{
-					objList.Load(m_TitleList, txtYear.Text);
+					objList.Load(m_TitleList, m_SearchedYear);
 				}
 				else
 				{

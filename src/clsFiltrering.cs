@@ -349,9 +349,9 @@ namespace ObteVio
         {
             try
             {
-                // Turns the reversed row index into a running count: with 10 rows, index 9 gives 2
-                // and index 0 gives 11.
-                int Count = m_TotalProfiles - e.ProgressPercentage + 1;
+                // Turns the reversed row index into a running count: with 10 rows, index 9 gives 1
+                // and index 0 gives 10.
+                int Count = m_TotalProfiles - e.ProgressPercentage;
                 if (FilteringProgress != null)
                     FilteringProgress(Count);
             }

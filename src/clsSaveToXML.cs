@@ -224,7 +224,6 @@ namespace ObteVio
         {
             try
             {
-                // The header declares windows-1252, but File.WriteAllText below writes UTF-8.
                 m_Sb.AppendLine(@"<?xml version=""1.0"" encoding=""windows-1252""?>");
                 m_Sb.AppendLine("<!--Exported from ObteVio-->"); // A good start
                 m_Sb.AppendLine("<Collection>");
@@ -254,9 +253,9 @@ namespace ObteVio
                             m_Bgw.CancelAsync();
                         }
 
-                        // Reports the row index, not a percentage. For example, ten rows report 0
-                        // through 9.
-                        m_Bgw.ReportProgress(i);
+                        // Reports the count of rows done, not a percentage. For example, ten rows
+                        // report 1 through 10.
+                        m_Bgw.ReportProgress(i + 1);
                     }
                 }
             }
@@ -286,7 +285,7 @@ namespace ObteVio
             try
             {
                 if (!m_WasCancelled)
-                    File.WriteAllText(m_FileName, m_Sb.ToString());
+                    File.WriteAllText(m_FileName, m_Sb.ToString(), Encoding.GetEncoding(1252));
                 ExportDoneEventHandler ExportDoneEvent = this.ExportDoneEvent;
                 if (ExportDoneEvent is object)
                     ExportDoneEvent();

@@ -295,7 +295,7 @@ namespace ObteVio
                         else
                         {
                             string exceptioMsg = string.Format("HTTPJolie exception: {0}", result.Description);
-                            if (Operators.CompareString(result.Description, "Timeout", false) == 0)
+                            if (Operators.CompareString(result.Description, clsJolie.cErrTimeout, false) == 0)
                             {
                                 // ignore TimeOut and wait for next call
                             }
@@ -789,6 +789,7 @@ namespace ObteVio
                         row["Aspect"] = "...";
                         row["Color"] = "...";
                         row["Runtime"] = 0;
+                        row["ParentID"] = string.Empty;
                         // Adult is true only for Adult-rated titles when adult ratings are not
                         // allowed.
                         if (Operators.CompareString(entry.Rating, "Adult", false) != 0 | clsSettings.AdultRatingAllowed)
