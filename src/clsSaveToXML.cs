@@ -224,6 +224,7 @@ namespace ObteVio
         {
             try
             {
+                m_Sb.Clear();
                 m_Sb.AppendLine(@"<?xml version=""1.0"" encoding=""windows-1252""?>");
                 m_Sb.AppendLine("<!--Exported from ObteVio-->"); // A good start
                 m_Sb.AppendLine("<Collection>");

@@ -168,16 +168,16 @@ namespace ObteVio
                 await Task.Run(() =>
                 {
                     // Row count is read once at the start, so the table must not be cleared or
-                    // reloaded while this runs; Load and ApplyFilters use AbortAdditional to stop
-                    // it first.
+                    // reloaded while this runs; Load, Clear and ApplyFilters use AbortAdditional
+                    // to stop it first.
                     for (int index = 0, loopTo = m_TitleTable.Rows.Count - 1; index <= loopTo; index++)
                     {
                         if (m_AbortAdditional)
                             break;
                         var row = m_TitleTable.Rows[index];
-                        // The service expects the ID without hyphens, e.g. "1-234567-890123.2"
-                        // becomes "1234567890123.2".
-                        string pid = Conversions.ToString(row["ID"]).Replace("-", "");
+                        // The service expects the ID without hyphens, as RawID holds it, e.g.
+                        // "1234567890123.2" where the grid shows "1-234567-890123.2".
+                        string pid = Conversions.ToString(row["RawID"]);
                         var objJolie = new clsJolie();
                         string parameters = string.Format(@"?cmd=""xml""&pid=""{0}""&ol=""true""&pers=""true""&original=""true""", pid);
                         var result = objJolie.GetResult(parameters);
@@ -355,6 +355,7 @@ namespace ObteVio
         {
             try
             {
+                AbortAdditional();
                 if (m_TitleTable is object)
                 {
                     m_TitleTable.Clear();
@@ -716,6 +717,7 @@ namespace ObteVio
         {
             try
             {
+                AbortAdditional();
                 if (m_TitleTable is null)
                 {
                     DefineDataset();
@@ -896,8 +898,6 @@ namespace ObteVio
                 }
 
                 var xmlResult = new StringBuilder();
-                // The declaration says windows-1252, and the file is written with
-                // Encoding.Default, so the two agree only where the system ANSI code page is 1252.
                 xmlResult.AppendLine(@"<?xml version=""1.0"" encoding=""windows-1252""?>");
                 xmlResult.AppendLine(@"<Collection>");
                 // Profiles are fetched one by one on the UI thread, so the window is unresponsive
@@ -921,7 +921,7 @@ namespace ObteVio
                 bool? result = sfd.ShowDialog();
                 if (result.GetValueOrDefault())
                 {
-                    File.WriteAllText(sfd.FileName, xmlResult.ToString(), System.Text.Encoding.Default);
+                    File.WriteAllText(sfd.FileName, xmlResult.ToString(), System.Text.Encoding.GetEncoding(1252));
                 }
             }
             catch (Exception ex)
