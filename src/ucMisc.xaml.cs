@@ -51,8 +51,8 @@ namespace ObteVio
 
             var caseType = DVD.SelectSingleNode("CaseType").InnerText;
 
-            // Only the node's presence matters; its text is ignored.
-            if (DVD.SelectSingleNode("CaseSlipCover") != null)
+            // A missing node counts as no slipcover, as does any text but "true".
+            if (Operators.CompareString(DVD.SelectSingleNode("CaseSlipCover")?.InnerText, "true", false) == 0)
             {
                 caseType = caseType + " Slipcover";
             }
@@ -99,12 +99,10 @@ namespace ObteVio
             }
         }
 
-        /// <summary>
-        /// Case type is not cleared here, so its text stays until the next Load.
-        /// </summary>
         public void Clear()
         {
             txtMediaType.Text = string.Empty;
+            txtCaseType.Text = string.Empty;
             txtRuntime.Text = string.Empty;
         }
     }
