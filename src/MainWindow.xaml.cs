@@ -288,7 +288,7 @@ namespace ObteVio
 							// "<temp>\123.xml". The file holds the online profile whose cast or
 							// crew is copied.
 							LocalPath = string.Format("{0}{1}.xml", LocalFile, m_SelectedPid);
-							System.IO.File.WriteAllText(LocalPath, HResult.RawData, System.Text.Encoding.Default);
+							System.IO.File.WriteAllText(LocalPath, HResult.RawData, System.Text.Encoding.GetEncoding(1252));
 						}
 						else
 						{
@@ -320,8 +320,11 @@ namespace ObteVio
 						}
 					}
 
-					// Delete the temporary file
-					System.IO.File.Delete(LocalPath);
+					// Delete the temporary file, if it was written
+					if (LocalPath != string.Empty)
+					{
+						System.IO.File.Delete(LocalPath);
+					}
 
 					// If any step after the dialog fails, the method returns false even though the
 					// user confirmed.
