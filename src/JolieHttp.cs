@@ -124,7 +124,7 @@ namespace ObteVio
                                     // Nothing arrived within the wait, so this blocks until a line
                                     // comes or the receive timeout fires.
                                     Resp = reader.ReadLine();
-                                    if (string.IsNullOrEmpty(Resp) & (i >= 1000))
+                                    if (string.IsNullOrEmpty(Resp) & (i >= 10))
                                     {
                                         Resp = cErrTimeout;
                                     }

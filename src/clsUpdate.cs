@@ -101,6 +101,8 @@ namespace ObteVio
                         ret = true;
                     }
                 }
+                sr.Close();
+                wc.Dispose();
             }
             catch (Exception ex)
             {

@@ -42,8 +42,9 @@ namespace ObteVio
 			{
 				grdCrew.Children.Clear();
 				grdCrew.RowDefinitions.Clear();
-				m_GroupIndent = 6;
-				m_CreditTypeIndent = 3;
+				m_EpisodeIndent = 0;
+				m_GroupIndent = 0;
+				m_CreditTypeIndent = 0;
 				m_rowNum = -1;
 			}
 			catch (Exception ex)
@@ -148,9 +149,9 @@ namespace ObteVio
 									{
 										m_GroupIndent = m_GroupIndent - 3;
 									}
-									else if (m_CreditTypeIndent > 0)
+									else if (m_EpisodeIndent > 0)
 									{
-										m_CreditTypeIndent = 0;
+										m_EpisodeIndent = 0;
 									}
 								}
 								else

@@ -38,13 +38,13 @@ namespace ObteVio
             StringBuilder sb = new StringBuilder();
 
             // The first piece is the exception type and message. It is appended before the loop
-            // and would be appended a second time if it contained ".vb:".
+            // and would be appended a second time if it contained ".cs:".
             sb.Append(arrErrors[0]);
             foreach (string err in arrErrors)
             {
-                // Only stack frames that carry ".vb:" source info are kept; all other frames are
+                // Only stack frames that carry ".cs:" source info are kept; all other frames are
                 // dropped.
-                if (err.Contains(".vb:"))
+                if (err.Contains(".cs:"))
                 {
                     sb.Append(err);
                 }
