@@ -49,10 +49,7 @@ namespace ObteVio
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception e = ex;
-				clsError.ShowError(e);
-				ProjectData.ClearProjectError();
+				clsError.ShowError(ex);
 			}
 		}
 		public void ShowCrew(string ProfileXML)
@@ -61,9 +58,9 @@ namespace ObteVio
 			{
 				m_Doc.LoadXml(ProfileXML);
 				System.Xml.XmlNodeList childNodes = m_Doc.SelectSingleNode("DVD/Credits").ChildNodes;
-				string value = string.Empty;
+				string LastCreditType = string.Empty;
 				AddHeader(GetCrewCount(childNodes), GetDiscreteCount(childNodes));
-				foreach (System.Xml.XmlNode xmlNode in childNodes)
+				foreach (System.Xml.XmlNode credit in childNodes)
 				{
 					RowDefinition rowDefinition = new RowDefinition();
 					rowDefinition.Height = new GridLength(1.0, GridUnitType.Auto);
@@ -72,82 +69,82 @@ namespace ObteVio
 					m_InCreditCount = checked(m_InCreditCount + 1);
 					checked
 					{
-						if (Operators.CompareString(xmlNode.Name, "Credit", false) == 0)
+						if (Operators.CompareString(credit.Name, "Credit", false) == 0)
 						{
-							string value2 = xmlNode.Attributes["FirstName"].Value;
-							string value3 = xmlNode.Attributes["MiddleName"].Value;
-							string value4 = xmlNode.Attributes["LastName"].Value;
-							string text = string.Format("{0} {1} {2}", value2, value3, value4).Replace("  ", " ");
-							string text2 = text;
-							string value5 = xmlNode.Attributes["CreditSubtype"].Value;
-							string value6 = xmlNode.Attributes["CreditType"].Value;
-							string value7 = xmlNode.Attributes["CreditedAs"].Value;
-							string value8 = xmlNode.Attributes["BirthYear"].Value;
-							if (Operators.CompareString(value8, "0", false) != 0)
+							string FirstName = credit.Attributes["FirstName"].Value;
+							string MiddleName = credit.Attributes["MiddleName"].Value;
+							string LastName = credit.Attributes["LastName"].Value;
+							string display = string.Format("{0} {1} {2}", FirstName, MiddleName, LastName).Replace("  ", " ");
+							string alt = display;
+							string CreditSubtype = credit.Attributes["CreditSubtype"].Value;
+							string CreditType = credit.Attributes["CreditType"].Value;
+							string CreditedAs = credit.Attributes["CreditedAs"].Value;
+							string BirthYear = credit.Attributes["BirthYear"].Value;
+							if (Operators.CompareString(BirthYear, "0", false) != 0)
 							{
-								text = string.Format("{0} ({1})", text, value8);
+								display = string.Format("{0} ({1})", display, BirthYear);
 							}
-							if (Operators.CompareString(value7, string.Empty, false) != 0)
+							if (Operators.CompareString(CreditedAs, string.Empty, false) != 0)
 							{
-								text += string.Format(" [{0}]", value7);
+								display += string.Format(" [{0}]", CreditedAs);
 							}
-							if (Operators.CompareString(value6, value, false) != 0)
+							if (Operators.CompareString(CreditType, LastCreditType, false) != 0)
 							{
-								AddCreditType(value6);
-								value = value6;
-								m_CreditTypeIndent = 3;
+								AddCreditType(CreditType);
+								LastCreditType = CreditType;
+								m_CreditTypeIndent = cIndentStep;
 								m_GroupIndent = 0;
 								m_InCreditCount = 0;
 							}
-							TextBlock textBlock = new TextBlock();
-							TextBlock textBlock2 = new TextBlock();
-							textBlock.Padding = new Thickness(0.0, 0.0, 10.0, 0.0);
-							textBlock.Text = Filler(m_EpisodeIndent, m_GroupIndent, m_CreditTypeIndent) + text + " ";
-							textBlock2.Text = value5;
+							TextBlock txtName = new TextBlock();
+							TextBlock txtSubtype = new TextBlock();
+							txtName.Padding = new Thickness(0.0, 0.0, 10.0, 0.0);
+							txtName.Text = Filler(m_EpisodeIndent, m_GroupIndent, m_CreditTypeIndent) + display + " ";
+							txtSubtype.Text = CreditSubtype;
 							ContextMenu contextMenu = new ContextMenu();
 							MenuItem menuItem = new MenuItem();
-							menuItem.Header = string.Format("Lookup {0} in IMDb", text2);
-							menuItem.Tag = text2;
+							menuItem.Header = string.Format("Lookup {0} in IMDb", alt);
+							menuItem.Tag = alt;
 							menuItem.Click += ImdbLookup;
 							contextMenu.Items.Add(menuItem);
 							MenuItem menuItem2 = new MenuItem();
 							menuItem2.Header = "Copy crew";
 							menuItem2.Click += CopyCrew;
 							contextMenu.Items.Add(menuItem2);
-							textBlock.ContextMenu = contextMenu;
+							txtName.ContextMenu = contextMenu;
 							if (m_InCreditCount % 2 == 1)
 							{
-								textBlock.Background = Brushes.MistyRose;
-								textBlock2.Background = Brushes.MistyRose;
+								txtName.Background = Brushes.MistyRose;
+								txtSubtype.Background = Brushes.MistyRose;
 							}
 							else
 							{
-								textBlock.Background = Brushes.Azure;
-								textBlock2.Background = Brushes.Azure;
+								txtName.Background = Brushes.Azure;
+								txtSubtype.Background = Brushes.Azure;
 							}
-							grdCrew.Children.Add(textBlock);
-							grdCrew.Children.Add(textBlock2);
-							Grid.SetRow(textBlock, m_rowNum);
-							Grid.SetRow(textBlock2, m_rowNum);
-							Grid.SetColumn(textBlock2, 1);
+							grdCrew.Children.Add(txtName);
+							grdCrew.Children.Add(txtSubtype);
+							Grid.SetRow(txtName, m_rowNum);
+							Grid.SetRow(txtSubtype, m_rowNum);
+							Grid.SetColumn(txtSubtype, 1);
 						}
 						else
 						{
-							string value9 = xmlNode.Attributes["Type"].Value;
-							string value10 = xmlNode.Attributes["Caption"].Value;
-							TextBlock textBlock3 = new TextBlock();
-							textBlock3.FontWeight = FontWeights.Bold;
-							if (Operators.CompareString(value9, "Group", false) != 0)
+							string type = credit.Attributes["Type"].Value;
+							string display = credit.Attributes["Caption"].Value;
+							TextBlock tb = new TextBlock();
+							tb.FontWeight = FontWeights.Bold;
+							if (Operators.CompareString(type, "Group", false) != 0)
 							{
-								if (Operators.CompareString(value9, "Episode", false) != 0)
+								if (Operators.CompareString(type, "Episode", false) != 0)
 								{
-									if (Operators.CompareString(value9, "EndDiv", false) != 0)
+									if (Operators.CompareString(type, "EndDiv", false) != 0)
 									{
 										throw new Exception("Unexpected divider Type");
 									}
 									if (m_GroupIndent > 0)
 									{
-										m_GroupIndent = m_GroupIndent - 3;
+										m_GroupIndent = m_GroupIndent - cIndentStep;
 									}
 									else if (m_EpisodeIndent > 0)
 									{
@@ -156,22 +153,22 @@ namespace ObteVio
 								}
 								else
 								{
-									textBlock3.Background = new SolidColorBrush((Color?)ColorConverter.ConvertFromString("#AAC0DF") ?? default(Color));
-									textBlock3.Text = value10;
-									m_EpisodeIndent = 3;
+									tb.Background = new SolidColorBrush((Color)ColorConverter.ConvertFromString("#AAC0DF"));
+									tb.Text = display;
+									m_EpisodeIndent = cIndentStep;
 								}
 							}
 							else
 							{
-								m_GroupIndent = m_GroupIndent + 3;
-								textBlock3.Background = new SolidColorBrush((Color?)ColorConverter.ConvertFromString("#BAD6D5") ?? default(Color));
-								textBlock3.Text = Filler(m_EpisodeIndent, m_GroupIndent, 0) + value10;
+								m_GroupIndent = m_GroupIndent + cIndentStep;
+								tb.Background = new SolidColorBrush((Color)ColorConverter.ConvertFromString("#BAD6D5"));
+								tb.Text = Filler(m_EpisodeIndent, m_GroupIndent, 0) + display;
 							}
-							if (Operators.CompareString(textBlock3.Text, string.Empty, false) != 0)
+							if (Operators.CompareString(tb.Text, string.Empty, false) != 0)
 							{
-								grdCrew.Children.Add(textBlock3);
-								Grid.SetRow(textBlock3, m_rowNum);
-								Grid.SetColumnSpan(textBlock3, 2);
+								grdCrew.Children.Add(tb);
+								Grid.SetRow(tb, m_rowNum);
+								Grid.SetColumnSpan(tb, 2);
 							}
 						}
 					}
@@ -179,27 +176,21 @@ namespace ObteVio
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception e = ex;
-				clsError.ShowError(e);
-				ProjectData.ClearProjectError();
+				clsError.ShowError(ex);
 			}
 		}
 		private void CopyCrew(object sender, RoutedEventArgs e)
 		{
 			try
 			{
-				string text = m_Doc.SelectSingleNode("DVD/Credits").OuterXml.Replace("š", "s").Replace("Š", "S").Replace("ž", "z")
+				string crew = m_Doc.SelectSingleNode("DVD/Credits").OuterXml.Replace("š", "s").Replace("Š", "S").Replace("ž", "z")
 					.Replace("Ž", "Z");
 				string innerXml = m_Doc.SelectSingleNode("DVD/Title").InnerXml;
-				Clipboard.SetText("<?xml version=\"1.0\" encoding=\"ISO-8859-1\"?>\r\n<CrewInformation>" + string.Format("<Title>{0}</Title>", innerXml) + text + "</CrewInformation>");
+				Clipboard.SetText("<?xml version=\"1.0\" encoding=\"ISO-8859-1\"?>\r\n<CrewInformation>" + string.Format("<Title>{0}</Title>", innerXml) + crew + "</CrewInformation>");
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception e2 = ex;
-				clsError.ShowError(e2);
-				ProjectData.ClearProjectError();
+				clsError.ShowError(ex);
 			}
 		}
 		private void ImdbLookup(object sender, RoutedEventArgs e)
@@ -207,14 +198,11 @@ namespace ObteVio
 			try
 			{
 				MenuItem menuItem = (MenuItem)sender;
-				Process.Start(string.Format("https://www.imdb.com/find?s=nm&q={0}&ref_=nv_sr_sm", Uri.EscapeDataString(Convert.ToString(RuntimeHelpers.GetObjectValue(menuItem.Tag)))));
+				Process.Start(string.Format("https://www.imdb.com/find?s=nm&q={0}&ref_=nv_sr_sm", Uri.EscapeDataString(Convert.ToString(menuItem.Tag))));
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception e2 = ex;
-				clsError.ShowError(e2);
-				ProjectData.ClearProjectError();
+				clsError.ShowError(ex);
 			}
 		}
 		private void AddCreditType(string CreditType)
@@ -222,10 +210,10 @@ namespace ObteVio
 			RowDefinition rowDefinition = new RowDefinition();
 			rowDefinition.Height = new GridLength(1.0, GridUnitType.Auto);
 			grdCrew.RowDefinitions.Add(rowDefinition);
-			string text = new string(' ', m_EpisodeIndent);
+			string Gap = new string(' ', m_EpisodeIndent);
 			TextBlock textBlock = new TextBlock();
 			textBlock.FontWeight = FontWeights.Bold;
-			textBlock.Text = text + CreditType;
+			textBlock.Text = Gap + CreditType;
 			grdCrew.Children.Add(textBlock);
 			Grid.SetRow(textBlock, m_rowNum);
 			m_rowNum = checked(m_rowNum + 1);
@@ -257,61 +245,51 @@ namespace ObteVio
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception e = ex;
-				clsError.ShowError(e);
-				ProjectData.ClearProjectError();
+				clsError.ShowError(ex);
 			}
 		}
 		private int GetCrewCount(System.Xml.XmlNodeList NodeList)
 		{
-			int num = 0;
+			int Count = 0;
 			try
 			{
-				foreach (object obj in NodeList)
+				foreach (System.Xml.XmlNode Node in NodeList)
 				{
-					if (Operators.CompareString(((System.Xml.XmlNode)obj).Name, "Credit", false) == 0)
+					if (Operators.CompareString(Node.Name, "Credit", false) == 0)
 					{
-						num = checked(num + 1);
+						Count = checked(Count + 1);
 					}
 				}
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception e = ex;
-				clsError.ShowError(e);
-				ProjectData.ClearProjectError();
+				clsError.ShowError(ex);
 			}
-			return num;
+			return Count;
 		}
 		private int GetDiscreteCount(System.Xml.XmlNodeList Nodelist)
 		{
 			List<string> list = new List<string>();
 			try
 			{
-				foreach (object obj in Nodelist)
+				foreach (System.Xml.XmlNode Node in Nodelist)
 				{
-					System.Xml.XmlNode xmlNode = (System.Xml.XmlNode)obj;
-					if (Operators.CompareString(xmlNode.Name, "Credit", false) == 0)
+					if (Operators.CompareString(Node.Name, "Credit", false) == 0)
 					{
-						string value = xmlNode.Attributes["FirstName"].Value;
-						string value2 = xmlNode.Attributes["MiddleName"].Value;
-						string value3 = xmlNode.Attributes["LastName"].Value;
-						string text = string.Format("{0} {1} {2}", value, value2, value3).Replace("  ", " ");
-						if (!list.Contains(text))
+						string FirstName = Node.Attributes["FirstName"].Value;
+						string MiddleName = Node.Attributes["MiddleName"].Value;
+						string LastName = Node.Attributes["LastName"].Value;
+						string name = string.Format("{0} {1} {2}", FirstName, MiddleName, LastName).Replace("  ", " ");
+						if (!list.Contains(name))
 						{
-							list.Add(text);
+							list.Add(name);
 						}
 					}
 				}
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception e = ex;
-				clsError.ShowError(e);
-				ProjectData.ClearProjectError();
+				clsError.ShowError(ex);
 			}
 			return list.Count;
 		}
