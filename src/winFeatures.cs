@@ -19,10 +19,7 @@ namespace ObteVio
         {
             try
             {
-                // Count - 1 as a double keeps an empty dictionary at -1, so the loop runs zero
-                // times. Example: 3 features give loopTo = 2, indices 0..2.
-                int loopTo = checked((int)Math.Round(unchecked(clsFeatures.FeatureDict.Count - 1d)));
-                for (int i = 0; i <= loopTo; i++)
+                for (int i = 0; i < clsFeatures.FeatureDict.Count; i++)
                 {
                     // ElementAtOrDefault walks Values from the start on each pass, so the loading
                     // order follows the dictionary's enumeration order.
@@ -38,10 +35,7 @@ namespace ObteVio
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                var e1 = ex;
-                clsError.ShowError(e1);
-                ProjectData.ClearProjectError();
+                clsError.ShowError(ex);
             }
         }
 
@@ -62,8 +56,7 @@ namespace ObteVio
         {
             try
             {
-                int loopTo = checked((int)Math.Round(unchecked(clsFeatures.FeatureDict.Count - 1d)));
-                for (int i = 0; i <= loopTo; i++)
+                for (int i = 0; i < clsFeatures.FeatureDict.Count; i++)
                 {
                     clsFeatures.sFeature sFeature = Enumerable.ElementAtOrDefault(clsFeatures.FeatureDict.Values, i);
                     // Child i is read as the box for the i-th dictionary value, which holds only
@@ -80,10 +73,7 @@ namespace ObteVio
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                var e1 = ex;
-                clsError.ShowError(e1);
-                ProjectData.ClearProjectError();
+                clsError.ShowError(ex);
             }
         }
 
@@ -101,16 +91,12 @@ namespace ObteVio
         {
             try
             {
-                int loopTo = checked((int)Math.Round(unchecked(spFeatures.Children.Count - 1d)));
-                for (int i = 0; i <= loopTo; i++)
+                for (int i = 0; i < spFeatures.Children.Count; i++)
                     ((CheckBox)spFeatures.Children[i]).IsChecked = Check;
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                var e1 = ex;
-                clsError.ShowError(e1);
-                ProjectData.ClearProjectError();
+                clsError.ShowError(ex);
             }
         }
     }
