@@ -24,12 +24,12 @@ namespace ObteVio
 
         public delegate void ExportStartedEventHandler(int TotalProfiles);
 
-        private ExportDoneEventHandler ExportDoneEvent;
+        public event ExportDoneEventHandler ExportDone;
 
-        private ExportProgressEventHandler ExportProgressEvent;
+        public event ExportProgressEventHandler ExportProgress;
 
-        private ExportStartedEventHandler ExportStartedEvent;
-        private BackgroundWorker withEventsField_m_Bgw;
+        public event ExportStartedEventHandler ExportStarted;
+        private BackgroundWorker _m_Bgw;
 
         private string m_FileName;
         private StringBuilder m_Sb;
@@ -46,97 +46,6 @@ namespace ObteVio
         }
 
         /// <summary>
-        /// Event add and remove use a compare-exchange loop, so handlers can be attached from any
-        /// thread without a lock.
-        /// </summary>
-        public event ExportDoneEventHandler ExportDone
-        {
-            add
-            {
-                ExportDoneEventHandler ExportDoneEvent = this.ExportDoneEvent;
-                ExportDoneEventHandler ExportDoneEvent2;
-                do
-                {
-                    ExportDoneEvent2 = ExportDoneEvent;
-                    ExportDoneEventHandler ExportDoneEvent3 = (ExportDoneEventHandler)(object)System.Delegate.Combine((System.Delegate)ExportDoneEvent2, (System.Delegate)value);
-                    ExportDoneEvent = System.Threading.Interlocked.CompareExchange<ExportDoneEventHandler>(ref this.ExportDoneEvent, ExportDoneEvent3, ExportDoneEvent2);
-                }
-                while ((object)ExportDoneEvent != (object)ExportDoneEvent2);
-            }
-
-            remove
-            {
-                ExportDoneEventHandler ExportDoneEvent = this.ExportDoneEvent;
-                ExportDoneEventHandler ExportDoneEvent2;
-                do
-                {
-                    ExportDoneEvent2 = ExportDoneEvent;
-                    ExportDoneEventHandler ExportDoneEvent3 = (ExportDoneEventHandler)(object)System.Delegate.Remove((System.Delegate)ExportDoneEvent2, (System.Delegate)value);
-                    ExportDoneEvent = System.Threading.Interlocked.CompareExchange<ExportDoneEventHandler>(ref this.ExportDoneEvent, ExportDoneEvent3, ExportDoneEvent2);
-                }
-                while ((object)ExportDoneEvent != (object)ExportDoneEvent2);
-            }
-        }
-
-        public event ExportProgressEventHandler ExportProgress
-        {
-            add
-            {
-                ExportProgressEventHandler ExportProgressEvent = this.ExportProgressEvent;
-                ExportProgressEventHandler ExportProgressEvent2;
-                do
-                {
-                    ExportProgressEvent2 = ExportProgressEvent;
-                    ExportProgressEventHandler ExportProgressEvent3 = (ExportProgressEventHandler)(object)System.Delegate.Combine((System.Delegate)ExportProgressEvent2, (System.Delegate)value);
-                    ExportProgressEvent = System.Threading.Interlocked.CompareExchange<ExportProgressEventHandler>(ref this.ExportProgressEvent, ExportProgressEvent3, ExportProgressEvent2);
-                }
-                while ((object)ExportProgressEvent != (object)ExportProgressEvent2);
-            }
-
-            remove
-            {
-                ExportProgressEventHandler ExportProgressEvent = this.ExportProgressEvent;
-                ExportProgressEventHandler ExportProgressEvent2;
-                do
-                {
-                    ExportProgressEvent2 = ExportProgressEvent;
-                    ExportProgressEventHandler ExportProgressEvent3 = (ExportProgressEventHandler)(object)System.Delegate.Remove((System.Delegate)ExportProgressEvent2, (System.Delegate)value);
-                    ExportProgressEvent = System.Threading.Interlocked.CompareExchange<ExportProgressEventHandler>(ref this.ExportProgressEvent, ExportProgressEvent3, ExportProgressEvent2);
-                }
-                while ((object)ExportProgressEvent != (object)ExportProgressEvent2);
-            }
-        }
-
-        public event ExportStartedEventHandler ExportStarted
-        {
-            add
-            {
-                ExportStartedEventHandler ExportStartedEvent = this.ExportStartedEvent;
-                ExportStartedEventHandler ExportStartedEvent2;
-                do
-                {
-                    ExportStartedEvent2 = ExportStartedEvent;
-                    ExportStartedEventHandler ExportStartedEvent3 = (ExportStartedEventHandler)(object)System.Delegate.Combine((System.Delegate)ExportStartedEvent2, (System.Delegate)value);
-                    ExportStartedEvent = System.Threading.Interlocked.CompareExchange<ExportStartedEventHandler>(ref this.ExportStartedEvent, ExportStartedEvent3, ExportStartedEvent2);
-                }
-                while ((object)ExportStartedEvent != (object)ExportStartedEvent2);
-            }
-
-            remove
-            {
-                ExportStartedEventHandler ExportStartedEvent = this.ExportStartedEvent;
-                ExportStartedEventHandler ExportStartedEvent2;
-                do
-                {
-                    ExportStartedEvent2 = ExportStartedEvent;
-                    ExportStartedEventHandler ExportStartedEvent3 = (ExportStartedEventHandler)(object)System.Delegate.Remove((System.Delegate)ExportStartedEvent2, (System.Delegate)value);
-                    ExportStartedEvent = System.Threading.Interlocked.CompareExchange<ExportStartedEventHandler>(ref this.ExportStartedEvent, ExportStartedEvent3, ExportStartedEvent2);
-                }
-                while ((object)ExportStartedEvent != (object)ExportStartedEvent2);
-            }
-        }
-
-        /// <summary>
         /// Setting the worker moves the DoWork, ProgressChanged and RunWorkerCompleted handlers
         /// from the old instance to the new one. Replacing the instance therefore keeps it wired.
         /// </summary>
@@ -144,7 +53,7 @@ namespace ObteVio
         {
             get
             {
-                return withEventsField_m_Bgw;
+                return _m_Bgw;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
@@ -153,19 +62,19 @@ namespace ObteVio
                 DoWorkEventHandler value_DoWork = new DoWorkEventHandler(m_Bgw_DoWork);
                 ProgressChangedEventHandler value_ProgressChanged = new ProgressChangedEventHandler(m_Bgw_ProgressChanged);
                 RunWorkerCompletedEventHandler value_RunWorkerCompleted = new RunWorkerCompletedEventHandler(m_Bgw_RunWorkerCompleted);
-                if (withEventsField_m_Bgw != null)
+                if (_m_Bgw != null)
                 {
-                    withEventsField_m_Bgw.DoWork -= value_DoWork;
-                    withEventsField_m_Bgw.ProgressChanged -= value_ProgressChanged;
-                    withEventsField_m_Bgw.RunWorkerCompleted -= value_RunWorkerCompleted;
+                    _m_Bgw.DoWork -= value_DoWork;
+                    _m_Bgw.ProgressChanged -= value_ProgressChanged;
+                    _m_Bgw.RunWorkerCompleted -= value_RunWorkerCompleted;
                 }
 
-                withEventsField_m_Bgw = value;
-                if (withEventsField_m_Bgw != null)
+                _m_Bgw = value;
+                if (_m_Bgw != null)
                 {
-                    withEventsField_m_Bgw.DoWork += value_DoWork;
-                    withEventsField_m_Bgw.ProgressChanged += value_ProgressChanged;
-                    withEventsField_m_Bgw.RunWorkerCompleted += value_RunWorkerCompleted;
+                    _m_Bgw.DoWork += value_DoWork;
+                    _m_Bgw.ProgressChanged += value_ProgressChanged;
+                    _m_Bgw.RunWorkerCompleted += value_RunWorkerCompleted;
                 }
             }
         }
@@ -272,7 +181,7 @@ namespace ObteVio
 
         private void m_Bgw_ProgressChanged(object sender, ProgressChangedEventArgs e)
         {
-            ExportProgressEventHandler ExportProgressEvent = this.ExportProgressEvent;
+            ExportProgressEventHandler ExportProgressEvent = ExportProgress;
             if (ExportProgressEvent is object)
                 ExportProgressEvent(e.ProgressPercentage);
         }
@@ -287,7 +196,7 @@ namespace ObteVio
             {
                 if (!m_WasCancelled)
                     File.WriteAllText(m_FileName, m_Sb.ToString(), Encoding.GetEncoding(1252));
-                ExportDoneEventHandler ExportDoneEvent = this.ExportDoneEvent;
+                ExportDoneEventHandler ExportDoneEvent = ExportDone;
                 if (ExportDoneEvent is object)
                     ExportDoneEvent();
             }
@@ -326,7 +235,7 @@ namespace ObteVio
                         m_TitleTable = TitleTable;
                         if (m_totalProfiles > 0)
                         {
-                            ExportStartedEventHandler ExportStartedEvent = this.ExportStartedEvent;
+                            ExportStartedEventHandler ExportStartedEvent = ExportStarted;
                             if (ExportStartedEvent is object)
                                 ExportStartedEvent(m_totalProfiles);
 
