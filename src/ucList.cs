@@ -102,9 +102,9 @@ namespace ObteVio
                 string output;
                 if (grdList.SelectedItem != null)
                 {
-                    // Column 5 is RawID, the unformatted profile ID, not the hyphenated ID shown
-                    // in the grid.
-                    output = Conversions.ToString(((DataRowView)grdList.SelectedItem)[5]);
+                    // RawID is the unformatted profile ID, not the hyphenated ID shown in the
+                    // grid.
+                    output = Conversions.ToString(((DataRowView)grdList.SelectedItem)[(int)eRowName.RawID]);
                 }
                 else
                 {
@@ -294,14 +294,14 @@ namespace ObteVio
                         }
                         else
                         {
-                            string exceptioMsg = string.Format("HTTPJolie exception: {0}", result.Description);
+                            string exceptionMsg = string.Format("HTTPJolie exception: {0}", result.Description);
                             if (Operators.CompareString(result.Description, clsJolie.cErrTimeout, false) == 0)
                             {
                                 // ignore TimeOut and wait for next call
                             }
                             else
                             {
-                                throw new ApplicationException(exceptioMsg);
+                                throw new ApplicationException(exceptionMsg);
                             }
                         }
 
@@ -375,8 +375,8 @@ namespace ObteVio
                 if (grdList.SelectedItem is object)
                 {
                     var rowView = (DataRowView)grdList.SelectedItem;
-                    string id = Conversions.ToString(rowView[5]);
-                    string rawTitle = Conversions.ToString(rowView[8]);
+                    string id = Conversions.ToString(rowView[(int)eRowName.RawID]);
+                    string rawTitle = Conversions.ToString(rowView[(int)eRowName.RawTitle]);
                     clsAmazon.LaunchAmazon(id, rawTitle);
                 }
             }
@@ -395,10 +395,10 @@ namespace ObteVio
                     var rowView = (DataRowView)grdList.SelectedItem;
                     // ParentID is preferred so that a box-set child opens its parent; RawID is
                     // used when ParentID is empty.
-                    string id = Conversions.ToString(rowView[15]);
+                    string id = Conversions.ToString(rowView[(int)eRowName.ParentID]);
                     if (Operators.CompareString(id, string.Empty, false) == 0)
                     {
-                        id = Conversions.ToString(rowView[5]);
+                        id = Conversions.ToString(rowView[(int)eRowName.RawID]);
                     }
 
                     clsAmazon.LaunchAmazon(id);
@@ -416,7 +416,7 @@ namespace ObteVio
             {
                 if (grdList.SelectedItem is object)
                 {
-                    string pid = Conversions.ToString(((DataRowView)grdList.SelectedItem)[5]);
+                    string pid = Conversions.ToString(((DataRowView)grdList.SelectedItem)[(int)eRowName.RawID]);
                     ProcessStartInfo sInfo = new ProcessStartInfo($@"{@"http://www.invelos.com/Forums.aspx?task=contributionnotes&type=DVD&ProfileUPC="}{pid}")
                     {
                         UseShellExecute = true
@@ -436,7 +436,7 @@ namespace ObteVio
             {
                 if (grdList.SelectedItem is object)
                 {
-                    string id = Conversions.ToString(((DataRowView)grdList.SelectedItem)[5]);
+                    string id = Conversions.ToString(((DataRowView)grdList.SelectedItem)[(int)eRowName.RawID]);
                     // Without locality only the part before the first dot is copied, e.g.
                     // "123456789012.2" becomes "123456789012".
                     if (clsSettings.IncludeLocality)
@@ -461,7 +461,7 @@ namespace ObteVio
             {
                 if (grdList.SelectedItem is object)
                 {
-                    string id = Conversions.ToString(((DataRowView)grdList.SelectedItem)[5]);
+                    string id = Conversions.ToString(((DataRowView)grdList.SelectedItem)[(int)eRowName.RawID]);
                     var argevent = Download;
                     if (argevent is object)
                         argevent(id);
@@ -475,9 +475,7 @@ namespace ObteVio
 
         /// <summary>
         /// Values are column ordinals into m_TitleTable and must match the Add order in
-        /// DefineDataset; the handlers index rows by literal numbers (5 = RawID, 8 = RawTitle, 15 =
-        /// ParentID) rather than by this enum, so reordering columns silently changes what they
-        /// read.
+        /// DefineDataset; the handlers index rows and grid columns by them.
         /// </summary>
         private enum eRowName : int
         {
@@ -669,10 +667,10 @@ namespace ObteVio
                     cmnuAmazon.IsEnabled = false;
                     cmnuAmazonTitle.IsEnabled = false;
                     var rowView = (DataRowView)grdList.SelectedItem;
-                    string id = Conversions.ToString(rowView[5]);
+                    string id = Conversions.ToString(rowView[(int)eRowName.RawID]);
                     // A numeric UPC part or a box-set parent allows the ID-based lookup; otherwise
                     // only the title lookup can apply.
-                    if (Information.IsNumeric(id.Split('.')[0]) || Operators.ConditionalCompareObjectNotEqual(rowView[15], string.Empty, false))
+                    if (Information.IsNumeric(id.Split('.')[0]) || Operators.ConditionalCompareObjectNotEqual(rowView[(int)eRowName.ParentID], string.Empty, false))
                     {
                         cmnuAmazon.IsEnabled = Conversions.ToBoolean(clsAmazon.SupportedSite(id));
                         cmnuAmazonTitle.IsEnabled = cmnuAmazon.IsEnabled;
@@ -697,7 +695,7 @@ namespace ObteVio
                 // for batch actions.
                 if (grdList.SelectedItem is object & !m_MultiSelect)
                 {
-                    string id = Conversions.ToString(((DataRowView)grdList.SelectedItem)[5]);
+                    string id = Conversions.ToString(((DataRowView)grdList.SelectedItem)[(int)eRowName.RawID]);
                     var argevent = TitleSelected;
                     if (argevent is object)
                         argevent(id);
@@ -871,12 +869,12 @@ namespace ObteVio
                 // Columns are regenerated on every rebind, so hiding RawID, RawTitle,
                 // OriginalTitle, Adult, Owned and ParentID must be repeated after each ItemsSource
                 // assignment; the indexes follow the DataTable column order.
-                grdList.Columns[5].Visibility = Visibility.Collapsed;
-                grdList.Columns[7].Visibility = Visibility.Collapsed;
-                grdList.Columns[8].Visibility = Visibility.Collapsed;
-                grdList.Columns[13].Visibility = Visibility.Collapsed;
-                grdList.Columns[14].Visibility = Visibility.Collapsed;
-                grdList.Columns[15].Visibility = Visibility.Collapsed;
+                grdList.Columns[(int)eRowName.RawID].Visibility = Visibility.Collapsed;
+                grdList.Columns[(int)eRowName.OriginalTitle].Visibility = Visibility.Collapsed;
+                grdList.Columns[(int)eRowName.RawTitle].Visibility = Visibility.Collapsed;
+                grdList.Columns[(int)eRowName.Adult].Visibility = Visibility.Collapsed;
+                grdList.Columns[(int)eRowName.Owned].Visibility = Visibility.Collapsed;
+                grdList.Columns[(int)eRowName.ParentID].Visibility = Visibility.Collapsed;
                 NumTitles = m_TitleTable.Rows.Count;
             }
             catch (Exception ex)
@@ -893,7 +891,7 @@ namespace ObteVio
                 var views = grdList.SelectedItems;
                 foreach (DataRowView drv in views)
                 {
-                    string id = Conversions.ToString(drv.Row[5]);
+                    string id = Conversions.ToString(drv.Row[(int)eRowName.RawID]);
                     pids.Add(id);
                 }
 
