@@ -29,35 +29,29 @@ namespace ObteVio
         {
             try
             {
+                // SelectSingleNode returns null when BoxSet/Contents is absent, and the next
+                // property access then throws into the catch below.
+                var ContentsNode = DVDNode.SelectSingleNode("BoxSet/Contents");
+                var PID = DVDNode.SelectSingleNode("ID_LocalityID").InnerText;
+
+                // An empty Contents node hides the whole panel, so nothing from a previous
+                // entry stays visible.
+                if (ContentsNode.ChildNodes.Count == 0) // Will happen if no children are found.
                 {
-                    var withBlock = default(XmlNode);
-                    // SelectSingleNode returns null when BoxSet/Contents is absent, and the next
-                    // property access then throws into the catch below.
-                    withBlock = DVDNode.SelectSingleNode("BoxSet/Contents");
-                    var PID = DVDNode.SelectSingleNode("ID_LocalityID").InnerText;
+                    Visibility = System.Windows.Visibility.Collapsed;
+                    return;
+                }
 
-                    // An empty Contents node hides the whole panel, so nothing from a previous
-                    // entry stays visible.
-                    if (withBlock.ChildNodes.Count == 0) // Will happen if no children are found.
-                    {
-                        Visibility = System.Windows.Visibility.Collapsed;
-                        return;
-                    }
+                Visibility = System.Windows.Visibility.Visible;
 
-                    Visibility = System.Windows.Visibility.Visible;
+                // Cleared before filling so loading another entry replaces the list rather
+                // than appending to it.
+                lstChildren.Items.Clear();
 
-                    {
-                        var withBlock1 = lstChildren;
-                        // Cleared before filling so loading another entry replaces the list rather
-                        // than appending to it.
-                        withBlock1.Items.Clear();
-
-                        foreach (XmlNode ChildNode in withBlock.ChildNodes)
-                        {
-                            var chPID = ChildNode.InnerText;
-                            withBlock1.Items.Add(chPID);
-                        }
-                    }
+                foreach (XmlNode ChildNode in ContentsNode.ChildNodes)
+                {
+                    var chPID = ChildNode.InnerText;
+                    lstChildren.Items.Add(chPID);
                 }
             }
             catch (Exception ex)
@@ -76,13 +70,13 @@ namespace ObteVio
                     var val = Conversions.ToString(lstChildren.SelectedValue);
                     // Items may carry a locality suffix after a dot; the part before the first dot
                     // is the bare ID, e.g. "ABC.2" gives "ABC".
-                    var castID = val.Split('.')[0];
+                    var bareID = val.Split('.')[0];
                     // A 16-character bare ID gets an "I" prefix, applied to both forms so the
                     // with-locality and without-locality text stay consistent.
-                    if (castID.Length == 16)
+                    if (bareID.Length == 16)
                     {
                         val = string.Format("I{0}", val);
-                        castID = string.Format("I{0}", castID);
+                        bareID = string.Format("I{0}", bareID);
                     }
 
                     // The setting picks between the full item text and the bare ID.
@@ -92,7 +86,7 @@ namespace ObteVio
                     }
                     else
                     {
-                        Clipboard.SetText(castID);
+                        Clipboard.SetText(bareID);
                     }               
                 }
             }

@@ -25,28 +25,24 @@ namespace ObteVio
         {
             try
             {
+                lstFeatures.Items.Clear();
+
+                // Shows only features marked Selected in FeatureDict, in that dictionary's
+                // enumeration order.
+                foreach (var feature in clsFeatures.FeatureDict.Values)
                 {
-                    var withBlock = lstFeatures;
-                    withBlock.Items.Clear();
-
-                    // Shows only features marked Selected in FeatureDict, in that dictionary's
-                    // enumeration order.
-                    foreach (var feature in clsFeatures.FeatureDict.Values)
+                    if (feature.Selected)
                     {
-                        if (feature.Selected)
-                        {
-                            ShowFeature(FeatureNode, feature.Name, feature.Header);
-                        }
-                    }
-
-                    // A placeholder row keeps the list from looking empty when no selected feature
-                    // is set.
-                    if (withBlock.Items.Count == 0)
-                    {
-                        withBlock.Items.Add("No features specified");
+                        ShowFeature(FeatureNode, feature.Name, feature.Header);
                     }
                 }
 
+                // A placeholder row keeps the list from looking empty when no selected feature
+                // is set.
+                if (lstFeatures.Items.Count == 0)
+                {
+                    lstFeatures.Items.Add("No features specified");
+                }
             }
             catch (Exception ex)
             {
