@@ -187,7 +187,7 @@ namespace ObteVio
             return result;
         }
 
-        private bool CheckAudio(XmlNode dVD)
+        private bool CheckAudio(XmlNode DVD)
         {
             bool result = false;
 
@@ -199,7 +199,7 @@ namespace ObteVio
                 {
                     // Lossless and Atmos are matched on the AudioFormat text of any one track; a
                     // title with no audio tracks fails.
-                    XmlNodeList AudioTracks = dVD.SelectSingleNode("Audio").SelectNodes("AudioTrack");
+                    XmlNodeList AudioTracks = DVD.SelectSingleNode("Audio").SelectNodes("AudioTrack");
 
                     if (AudioTracks.Count == 0)
                         result = false;
@@ -233,7 +233,7 @@ namespace ObteVio
             return result;
         }
 
-        private bool CheckLang(XmlNode dVD)
+        private bool CheckLang(XmlNode DVD)
         {
             bool result = false;
 
@@ -244,7 +244,7 @@ namespace ObteVio
                 else
                 {
                     // A language matches if any audio track's AudioContent equals it exactly.
-                    XmlNodeList AudioTracks = dVD.SelectSingleNode("Audio").SelectNodes("AudioTrack");
+                    XmlNodeList AudioTracks = DVD.SelectSingleNode("Audio").SelectNodes("AudioTrack");
 
                     if (AudioTracks.Count == 0)
                         result = false;
@@ -276,7 +276,7 @@ namespace ObteVio
             return result;
         }
 
-        private bool CheckSub(XmlNode dVD)
+        private bool CheckSub(XmlNode DVD)
         {
             bool result = false;
 
@@ -288,7 +288,7 @@ namespace ObteVio
                 {
                     // Unlike audio, an empty subtitle list is not treated specially; with no match
                     // the result just stays false.
-                    XmlNodeList SubTrack = dVD.SelectSingleNode("Subtitles").SelectNodes("Subtitle");
+                    XmlNodeList SubTrack = DVD.SelectSingleNode("Subtitles").SelectNodes("Subtitle");
                     
                     foreach (XmlNode Track in SubTrack)
                     { 
@@ -419,25 +419,22 @@ namespace ObteVio
                 ProgressChangedEventHandler ProgressHandler = new ProgressChangedEventHandler(m_Bgw_ProgressChanged);
                 RunWorkerCompletedEventHandler CompletedHandler = new RunWorkerCompletedEventHandler(m_Bgw_RunWorkerCompleted);
 
-                BackgroundWorker Value1 = _m_Bgw;
-
-                if (Value1 != null)
+                if (_m_Bgw != null)
                 {
                     // Removing freshly created delegates works because delegate equality compares
                     // target and method, not the delegate instance.
-                    Value1.DoWork -= DoWorkHandler;
-                    Value1.ProgressChanged -= ProgressHandler;
-                    Value1.RunWorkerCompleted -= CompletedHandler;
+                    _m_Bgw.DoWork -= DoWorkHandler;
+                    _m_Bgw.ProgressChanged -= ProgressHandler;
+                    _m_Bgw.RunWorkerCompleted -= CompletedHandler;
                 }
 
                 _m_Bgw = value;
-                Value1 = _m_Bgw;
 
-                if (Value1 != null)
+                if (_m_Bgw != null)
                 {
-                    Value1.DoWork += DoWorkHandler;
-                    Value1.ProgressChanged += ProgressHandler;
-                    Value1.RunWorkerCompleted += CompletedHandler;
+                    _m_Bgw.DoWork += DoWorkHandler;
+                    _m_Bgw.ProgressChanged += ProgressHandler;
+                    _m_Bgw.RunWorkerCompleted += CompletedHandler;
                 }
             }
         }
