@@ -242,7 +242,7 @@ namespace ObteVio
 				string strXMLCommand;
 				TCPResult HResult;
 				bool Failed = false;
-				string LocalFile = System.IO.Path.GetTempPath();
+				string TempPath = System.IO.Path.GetTempPath();
 				string LocalPath = string.Empty;
 				string LocalName = string.Empty;
 				// A null IsCast copies both cast and crew, true copies cast only, false crew only,
@@ -287,7 +287,7 @@ namespace ObteVio
 							// GetTempPath ends with a separator, so pid "123" gives a file like
 							// "<temp>\123.xml". The file holds the online profile whose cast or
 							// crew is copied.
-							LocalPath = string.Format("{0}{1}.xml", LocalFile, m_SelectedPid);
+							LocalPath = string.Format("{0}{1}.xml", TempPath, m_SelectedPid);
 							System.IO.File.WriteAllText(LocalPath, HResult.RawData, System.Text.Encoding.GetEncoding(1252));
 						}
 						else
@@ -536,7 +536,7 @@ namespace ObteVio
 			{
 				// Ping returns the plugin version. Anything from 0.0 up to but not including 1.30
 				// is too old, and a version not above 0.0 is handled as no contact.
-				Version strMinVersion = new Version(1, 30);
+				Version MinVersion = new Version(1, 30);
 
 				// Load settings
 				clsSettings.Load();
@@ -544,17 +544,17 @@ namespace ObteVio
 				clsWindowPosition.SetWindowPos(this);
 
 				// Check that HTTPJolie is installed
-				Version NCVersion = modCommon.g_Jolie.Ping();
-				if (NCVersion >= strMinVersion)
+				Version JolieVersion = modCommon.g_Jolie.Ping();
+				if (JolieVersion >= MinVersion)
 				{
 					// Load the stuff in the GUI
 					EnableInput(true);
 					LoadLocalities();
 					txtTitle.Focus();
 				}
-				else if (NCVersion > new Version(0, 0))
+				else if (JolieVersion > new Version(0, 0))
 				{
-					MessageBox.Show("HTTPJolie version " + NCVersion.ToString() + " found. Version " + strMinVersion.ToString() + " or later needed.", AppInfo.ProductName, MessageBoxButton.OK, MessageBoxImage.Warning);
+					MessageBox.Show("HTTPJolie version " + JolieVersion.ToString() + " found. Version " + MinVersion.ToString() + " or later needed.", AppInfo.ProductName, MessageBoxButton.OK, MessageBoxImage.Warning);
 					Close();
 				}
 				else
@@ -814,11 +814,11 @@ namespace ObteVio
 		{
 			try
 			{
-				string strParent = Convert.ToString(txtContribNotes.Tag);
+				string Pid = Convert.ToString(txtContribNotes.Tag);
 
-				if (strParent != string.Empty)
+				if (Pid != string.Empty)
 				{
-					Process.Start("http://www.invelos.com/Forums.aspx?task=contributionnotes&type=DVD&ProfileUPC=" + strParent);
+					Process.Start("http://www.invelos.com/Forums.aspx?task=contributionnotes&type=DVD&ProfileUPC=" + Pid);
 				}
 			}
 			catch (Exception ex)
