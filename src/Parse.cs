@@ -27,9 +27,7 @@ namespace ObteVio
                 TitlesList Tl = JsonConvert.DeserializeObject<TitlesList>(Indata);
 
                 // We need a key. We use concatenate for simplicity. We want to sort but SortedList on Combobox does not work. We therefore padd the list index
-                int i;
-                var loopTo = Tl.TitleEntries.Length - 1;
-                for (i = 0; i <= loopTo; i++)
+                for (int i = 0; i < Tl.TitleEntries.Length; i++)
                 {
 
                     // Key is title, year and zero-padded index, for example "Alien 1979 0003". The

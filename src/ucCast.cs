@@ -259,8 +259,8 @@ namespace ObteVio
         /// Adds the header.
         /// </summary>
         /// <param name="TotalCount">The total cast count.</param>
-        /// <param name="DisceteCount">The discrete actor count.</param>
-        private void AddHeader(int TotalCount, int DisceteCount)
+        /// <param name="DiscreteCount">The discrete actor count.</param>
+        private void AddHeader(int TotalCount, int DiscreteCount)
         {
             try
             {
@@ -274,10 +274,10 @@ namespace ObteVio
                 tbox.HorizontalAlignment = System.Windows.HorizontalAlignment.Center;
                 // Only one figure is shown when no actor appears twice. Otherwise the header shows
                 // total credits / distinct people, e.g. "Cast (12 / 10)".
-                if (TotalCount == DisceteCount)
+                if (TotalCount == DiscreteCount)
                     tbox.Text = $"Cast ({TotalCount})";
                 else
-                    tbox.Text = $"Cast ({TotalCount} / {DisceteCount})";
+                    tbox.Text = $"Cast ({TotalCount} / {DiscreteCount})";
                 grdCast.Children.Add(tbox);
                 Grid.SetColumnSpan(tbox, 2);
             }

@@ -900,7 +900,7 @@ namespace ObteVio
                 xmlResult.AppendLine(@"<Collection>");
                 // Profiles are fetched one by one on the UI thread, so the window is unresponsive
                 // until all selected profiles are downloaded.
-                for (int i = 0, loopTo = pids.Count - 1; i <= loopTo; i++)
+                for (int i = 0; i < pids.Count; i++)
                 {
                     string pid = pids[i];
                     string parameters = string.Format(@"?cmd=""xml""&pid=""{0}""&ol=""true""&raw=""true""", pid);
